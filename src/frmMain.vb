@@ -71,10 +71,10 @@ Public Class frmMain
             byt = System.Text.Encoding.UTF8.GetBytes(strMessage)
             objNetwordStream.Write(byt, 0, byt.Length)
 
-            lstClient.Items.Add("SENT:" + strMessage)
+            DoDispClient("SENT:" + strMessage)
 
         Catch ex As Exception
-            lstClient.Items.Add(ex.Message)
+            DoDispClient(ex.Message)
         End Try
         objUdpClient.Close()
 
@@ -197,6 +197,7 @@ Public Class frmMain
         ' The button caption doubles as the Auto on/off state.
         If btnContStart.Text = "Auto" Then
             btnContStart.Text = "Stop"
+            Loc_ClientInterval = 0
             tmrAuto.Interval = 100
             tmrAuto.Enabled = True
             btnSend.Enabled = True
@@ -352,7 +353,7 @@ Public Class frmMain
         Loc_SystemCount = 0
         ' The timer ticks every 100 ms, so seconds are multiplied by 10 to get a tick count. For
         ' example "3" gives 30 ticks, which is 3 s. The value is read when a send fires and
-        ' applies to the next wait. Loc_ClientInterval starts at 0, so the first tick after Auto
+        ' applies to the next wait. Auto sets Loc_ClientInterval to 0, so the first tick after Auto
         ' sends at once.
         Loc_ClientInterval = CInt(Val(txtINTERVAL.Text)) * C_MINRCVLEN
 
