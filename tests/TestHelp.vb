@@ -59,3 +59,23 @@ Module TestHelp
     End Function
 
 End Module
+
+'====================================================================
+' Every form that closes saves its port and host: the user's own are put back after the run.
+<CollectionDefinition("Forms")>
+Public Class FormsCollection
+    Implements ICollectionFixture(Of SavedSettingsKeeper)
+End Class
+
+Public Class SavedSettingsKeeper
+    Implements IDisposable
+
+    Dim Loc_sPort As String = GetSetting("UDPTOOL", "UDPNET", "Port", "50000")
+    Dim Loc_sHost As String = GetSetting("UDPTOOL", "UDPNET", "RemoteHost", "localhost")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SaveSetting("UDPTOOL", "UDPNET", "Port", Loc_sPort)
+        SaveSetting("UDPTOOL", "UDPNET", "RemoteHost", Loc_sHost)
+    End Sub
+
+End Class
