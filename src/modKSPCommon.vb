@@ -11,7 +11,6 @@ Module modKSPCommon
     Dim Loc_LogFolder As String = ""
     Dim Loc_LogLock As New Object
 
-    Dim Loc_objUdpRecv As UdpClient = Nothing
     Dim Loc_QueueDAT1 As New Queue(Of String)
 
     '============================================================
@@ -37,7 +36,7 @@ Module modKSPCommon
         Try
             sFile = Path.Combine(Loc_LogFolder, Loc_LogMainName + ".log")
             SyncLock Loc_LogLock
-                File.AppendAllText(sFile, Now.ToString("yyyy/MM/dd ") + DoRetNowTime4LogEtc() + _
+                File.AppendAllText(sFile, Now.ToString("yyyy/MM/dd HH:mm:ss.fff") + _
                     ":[" + iLevel.ToString + "][" + iKind.ToString + "]:" + sMsg + vbCrLf)
             End SyncLock
         Catch ex As Exception
@@ -83,11 +82,10 @@ Module modKSPCommon
     '============================================================
     Public Function DoRetChrFromHex(ByVal sHex As String) As String
         Dim sbChr As New System.Text.StringBuilder
-        Dim i As Integer
-        ' Two hex digits make one character. An odd last digit is dropped, as in the sends.
-        For i = 0 To sHex.Length \ 2 - 1
-            sbChr.Append(ChrW(DoRetValHex(sHex.Substring(i * 2, 2))))
-        Next i
+        ' One character per byte of the hex, so an odd last digit is dropped, as in the sends.
+        For Each bytOne As Byte In DoRetBytesFromHex(sHex)
+            sbChr.Append(ChrW(bytOne))
+        Next
         Return sbChr.ToString
     End Function
 
@@ -118,9 +116,10 @@ Module modKSPCommon
 
     '============================================================
     Public Sub KSPUDP_RecvAsync(ByVal iPort As Integer)
+        Dim objUdpClient As UdpClient
         Try
-            Loc_objUdpRecv = New UdpClient(iPort)
-            Loc_objUdpRecv.BeginReceive(AddressOf DoUDPRecvCallback, Loc_objUdpRecv)
+            objUdpClient = New UdpClient(iPort)
+            objUdpClient.BeginReceive(AddressOf DoUDPRecvCallback, objUdpClient)
         Catch ex As Exception
             KSPWrite_Logging(G_MyLOGLevelAlways, 2, "KSPUDP_RecvAsync:例外エラー:" + ex.Message)
         End Try
