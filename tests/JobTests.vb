@@ -92,7 +92,7 @@ Public Class JobTests
                 Assert.Equal(bytWant, DoReadBytes(objServer, bytWant.Length + 1))
             End Using
             Assert.Equal(1, DoCountLines(frm.lstClient, "SENT:hello 送信"))
-            Assert.Contains("SENT:hello 送信", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log", "TCPUDPNET_" + Now.ToString("dd") + ".log")))
+            Assert.Contains("SENT:hello 送信", File.ReadAllText(DoDayLogFile()))
             objListener.Stop()
         End Using
     End Sub
@@ -214,7 +214,7 @@ Public Class JobTests
             Assert.Equal(1, DoCountLines(frm.lstListen, "ERR["))
             Assert.Contains("TCPListen_Open1", File.ReadAllText(Path.Combine(sLogDir, "TCPUDPNET.log")))
             Assert.Contains(frm.lstListen.Items(0).ToString.Split(New Char() {":"c}, 4)(3),
-                            File.ReadAllText(Path.Combine(sLogDir, "TCPUDPNET_" + Now.ToString("dd") + ".log")))
+                            File.ReadAllText(DoDayLogFile()))
             objBusy.Stop()
         End Using
     End Sub

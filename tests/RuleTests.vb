@@ -32,7 +32,7 @@ Public Class RuleTests
     <Fact>
     Public Sub DayOfMonthLog_BegunAfreshOnlyAfterAnotherDate()
         KSPLoggingInit_WithMainName("TCPUDPNET")
-        Dim sFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log", "TCPUDPNET_" + Now.ToString("dd") + ".log")
+        Dim sFile As String = DoDayLogFile()
         File.WriteAllText(sFile, "last month" + vbCrLf)
         File.SetLastWriteTime(sFile, Now.AddMonths(-1))
         DoLog1_DayOfMonth("first today")

@@ -29,6 +29,10 @@ Module TestHelp
         Return iCnt
     End Function
 
+    Public Function DoDayLogFile() As String
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log", "TCPUDPNET_" + Now.ToString("dd") + ".log")
+    End Function
+
     Public Function DoFreePort() As Integer
         Dim objListener As New TcpListener(IPAddress.Loopback, 0)
         objListener.Start()
