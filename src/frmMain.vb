@@ -51,7 +51,7 @@ Public Class frmMain
 
         Dim strHost As String
         Dim nPort As Integer
-        Dim objUdpClient As TcpClient
+        Dim objUdpClient As TcpClient = Nothing
         Dim objNetwordStream As NetworkStream
         Dim strMessage As String
 
@@ -59,24 +59,29 @@ Public Class frmMain
 
         nPort = Val(Trim(txtPortNo.Text))
 
-        objUdpClient = New TcpClient(strHost, nPort)
-
-        objNetwordStream = objUdpClient.GetStream
-
         strMessage = Trim(txtMessage.Text)
 
         Try
-            ' Enter sends the raw text as UTF-8, not hex-decoded like the Send button. Each call
-            ' opens and closes its own connection.
+            ' Enter sends the raw text as UTF-8, not hex-decoded like the Send button. In TCP mode
+            ' each call opens and closes its own connection; in UDP mode it sends one datagram.
             byt = System.Text.Encoding.UTF8.GetBytes(strMessage)
-            objNetwordStream.Write(byt, 0, byt.Length)
+            If G_TCP_UDP = 0 Then
+                objUdpClient = New TcpClient(strHost, nPort)
+
+                objNetwordStream = objUdpClient.GetStream
+                objNetwordStream.Write(byt, 0, byt.Length)
+            Else
+                Using objUdp As New UdpClient()
+                    objUdp.Send(byt, byt.Length, strHost, nPort)
+                End Using
+            End If
 
             DoDispClient("SENT:" + strMessage)
 
         Catch ex As Exception
             DoDispClient(ex.Message)
         End Try
-        objUdpClient.Close()
+        If objUdpClient IsNot Nothing Then objUdpClient.Close()
 
     End Sub
 

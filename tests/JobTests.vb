@@ -85,16 +85,36 @@ Public Class JobTests
             Dim objListener As TcpListener = DoStartPeer(frm)
             Dim bytWant() As Byte = System.Text.Encoding.UTF8.GetBytes("hello 送信")
             frm.txtMessage.Text = "hello 送信"
-            ' Enter in the message box: the text box raises KeyPress as a typed key does.
-            GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-                .Invoke(frm.txtMessage, New Object() {New KeyPressEventArgs(ControlChars.Cr)})
+            DoPressEnter(frm)
             Using objServer As TcpClient = objListener.AcceptTcpClient()
                 Assert.Equal(bytWant, DoReadBytes(objServer, bytWant.Length + 1))
             End Using
             Assert.Equal(1, DoCountLines(frm.lstClient, "SENT:hello 送信"))
             Assert.Contains("SENT:hello 送信", File.ReadAllText(DoDayLogFile()))
             objListener.Stop()
+
+            ' No server there: the error is shown in the list, and nothing says SENT.
+            frm.txtPortNo.Text = DoFreePort().ToString
+            DoPressEnter(frm)
+            Assert.Equal(1, DoCountLines(frm.lstClient, "SENT:"))
+            Assert.Equal(2, frm.lstClient.Items.Count)
+
+            ' UDP mode: one datagram.
+            Using objPeer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+                G_TCP_UDP = 1
+                frm.txtPortNo.Text = CType(objPeer.Client.LocalEndPoint, IPEndPoint).Port.ToString
+                DoPressEnter(frm)
+                objPeer.Client.ReceiveTimeout = 3000
+                Assert.Equal(bytWant, objPeer.Receive(Nothing))
+            End Using
+            Assert.Equal(2, DoCountLines(frm.lstClient, "SENT:hello 送信"))
         End Using
+    End Sub
+
+    ' Enter in the message box: the text box raises KeyPress as a typed key does.
+    Private Sub DoPressEnter(ByVal frm As frmMain)
+        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+            .Invoke(frm.txtMessage, New Object() {New KeyPressEventArgs(ControlChars.Cr)})
     End Sub
 
     <Fact>
