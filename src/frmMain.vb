@@ -504,7 +504,9 @@ Public Class frmMain
             tmrTCPClient.Enabled = True
 
         Catch ex As Exception
-
+            ' The reason is shown, and the socket that failed to connect is released.
+            DoDispTextClient("ERR[" + ex.Message + "]")
+            If Loc_objTcpClient IsNot Nothing Then Loc_objTcpClient.Close()
         End Try
 
     End Sub
