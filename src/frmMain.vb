@@ -51,8 +51,8 @@ Public Class frmMain
 
         Dim strHost As String
         Dim nPort As Integer
-        Dim objUdpClient As TcpClient = Nothing
-        Dim objNetwordStream As NetworkStream
+        Dim objTcpClient As TcpClient = Nothing
+        Dim objNetworkStream As NetworkStream
         Dim strMessage As String
 
         strHost = Trim(txtRemoteHost.Text)
@@ -66,13 +66,13 @@ Public Class frmMain
             ' each call opens and closes its own connection; in UDP mode it sends one datagram.
             byt = System.Text.Encoding.UTF8.GetBytes(strMessage)
             If G_TCP_UDP = 0 Then
-                objUdpClient = New TcpClient(strHost, nPort)
+                objTcpClient = New TcpClient(strHost, nPort)
 
-                objNetwordStream = objUdpClient.GetStream
-                objNetwordStream.Write(byt, 0, byt.Length)
+                objNetworkStream = objTcpClient.GetStream
+                objNetworkStream.Write(byt, 0, byt.Length)
             Else
-                Using objUdp As New UdpClient()
-                    objUdp.Send(byt, byt.Length, strHost, nPort)
+                Using objUdpClient As New UdpClient()
+                    objUdpClient.Send(byt, byt.Length, strHost, nPort)
                 End Using
             End If
 
@@ -81,7 +81,7 @@ Public Class frmMain
         Catch ex As Exception
             DoDispClient(ex.Message)
         End Try
-        If objUdpClient IsNot Nothing Then objUdpClient.Close()
+        If objTcpClient IsNot Nothing Then objTcpClient.Close()
 
     End Sub
 
