@@ -21,7 +21,7 @@ Public Class frmMain
     '            受    信    ル    ー    チ    ン
     '***************************************************************** TCP/IP ***********
     Dim Loc_TcpListenerOpenFlag1 As Integer = 0
-    Dim Loc_TcpListenConnnectFlag1 As Integer = 0
+    Dim Loc_TcpListenConnectFlag1 As Integer = 0
     Dim Loc_objTcpListener1 As TcpListener = Nothing
     Dim Loc_objTcpListenClient1 As TcpClient = Nothing
     Dim Loc_objNetworkStream1 As NetworkStream = Nothing
@@ -248,16 +248,16 @@ Public Class frmMain
             ' AcceptTcpClient blocks until a client arrives, so it is only called once Pending
             ' reports a waiting connection. Otherwise this timer would freeze the UI thread.
             If Loc_objTcpListener1.Pending() = False Then
-                If Loc_TcpListenConnnectFlag1 = 0 Then Exit Sub
+                If Loc_TcpListenConnectFlag1 = 0 Then Exit Sub
             Else
                 ' Only one accepted client is served at a time. A new incoming connection closes
                 ' and replaces the current one.
-                If Loc_TcpListenConnnectFlag1 = 1 Then TCPListenClient_Close1()
+                If Loc_TcpListenConnectFlag1 = 1 Then TCPListenClient_Close1()
                 Loc_objTcpListenClient1 = Loc_objTcpListener1.AcceptTcpClient()
-                Loc_TcpListenConnnectFlag1 = 1
+                Loc_TcpListenConnectFlag1 = 1
             End If
 
-            If Loc_TcpListenConnnectFlag1 = 1 Then
+            If Loc_TcpListenConnectFlag1 = 1 Then
 
                 ' The hidden text box acts as a trigger: writing the marker raises TextChanged,
                 ' which does the read. The marker is only written while the box is empty, so a
@@ -450,14 +450,14 @@ Public Class frmMain
 
         ' The accepted client is closed before the listener is stopped. Both steps ignore close
         ' errors so the flags are always reset.
-        If Loc_TcpListenConnnectFlag1 = 1 Then
+        If Loc_TcpListenConnectFlag1 = 1 Then
             Try
                 Loc_objTcpListenClient1.Close()
                 Loc_objTcpListenClient1 = Nothing
                 Loc_objNetworkStream1 = Nothing
             Catch ex As Exception
             End Try
-            Loc_TcpListenConnnectFlag1 = 0
+            Loc_TcpListenConnectFlag1 = 0
         End If
 
         If Loc_TcpListenerOpenFlag1 Then
@@ -480,7 +480,7 @@ Public Class frmMain
             Loc_objNetworkStream1 = Nothing
         Catch ex As Exception
         End Try
-        Loc_TcpListenConnnectFlag1 = 0
+        Loc_TcpListenConnectFlag1 = 0
 
     End Sub
 
