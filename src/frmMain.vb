@@ -8,7 +8,7 @@ Public Class frmMain
     Dim encSjis As Encoding = System.Text.Encoding.GetEncoding("shift-jis")
     Dim Loc_FirstTime As Long
 
-    Private Const C_MINRCVLEN As Integer = 10 '最小受信長
+    Private Const C_AUTO_TICKS_PER_SEC As Integer = 10 'tmrAuto(100ms)の1秒あたりのTick数
 
     Dim G_ListenPortNo1 As Integer           '指定ポート
     Dim Loc_SystemCount As Integer           '0から+1しています
@@ -360,7 +360,7 @@ Public Class frmMain
         ' example "3" gives 30 ticks, which is 3 s. The value is read when a send fires and
         ' applies to the next wait. Auto sets Loc_ClientInterval to 0, so the first tick after Auto
         ' sends at once.
-        Loc_ClientInterval = CInt(Val(txtINTERVAL.Text)) * C_MINRCVLEN
+        Loc_ClientInterval = CInt(Val(txtINTERVAL.Text)) * C_AUTO_TICKS_PER_SEC
 
         If txtEventAuto.Text <> C_TCP_EVENT Then
             txtEventAuto.Text = C_TCP_EVENT
