@@ -10,7 +10,7 @@ Public Class frmMain
 
     Private Const C_AUTO_TICKS_PER_SEC As Integer = 10 'tmrAuto(100ms)の1秒あたりのTick数
 
-    Dim G_ListenPortNo1 As Integer           '指定ポート
+    Dim Loc_ListenPortNo1 As Integer         '指定ポート
     Dim Loc_SystemCount As Integer           '0から+1しています
     Dim Loc_ClientInterval As Integer
 
@@ -152,9 +152,9 @@ Public Class frmMain
     Private Sub btnRcvStart_Click(sender As Object, e As EventArgs) Handles btnRcvStart.Click
 
         txtPortNo2.Text = txtPortNo2.Text.Trim
-        G_ListenPortNo1 = Val(txtPortNo2.Text)
+        Loc_ListenPortNo1 = Val(txtPortNo2.Text)
         ' Val returns 0 for empty or non-numeric text, so such input is rejected here too.
-        If G_ListenPortNo1 < 1 Then
+        If Loc_ListenPortNo1 < 1 Then
             MsgBox("正しいポート番号を指定してください。", MsgBoxStyle.Critical, Me.Text)
             Exit Sub
         End If
@@ -164,7 +164,7 @@ Public Class frmMain
         If G_TCP_UDP = 0 Then
             TCPListen_Open1()
         Else
-            KSPUDP_RecvAsync(G_ListenPortNo1)
+            KSPUDP_RecvAsync(Loc_ListenPortNo1)
             ' In UDP mode, each 100 ms tick takes at most one queued datagram off the queue.
             tmrListen.Interval = 100
             tmrListen.Start()
@@ -427,7 +427,7 @@ Public Class frmMain
         Try
 
             ' IPAddress.Any accepts connections on every local interface.
-            Loc_objTcpListener1 = New TcpListener(IPAddress.Any, G_ListenPortNo1)
+            Loc_objTcpListener1 = New TcpListener(IPAddress.Any, Loc_ListenPortNo1)
             Loc_objTcpListener1.Start()
 
             Loc_objTcpListenClient1 = Nothing
