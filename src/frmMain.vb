@@ -721,9 +721,7 @@ Public Class frmMain
     End Sub
     '============================================================
     Public Sub DoDispListen_RcvData(ByVal sSndRcv As String)
-        Dim sTitle As String
-        sTitle = "RCV"
-        Call DoDispListen_SndRcvData(sTitle, sSndRcv)
+        Call DoDispListen_SndRcvData("RCV", sSndRcv)
     End Sub
     '============================================================
     Public Sub DoDispListen_SndRcvData(ByVal sTitle As String, ByVal sSndRcv As String)
@@ -742,7 +740,7 @@ Public Class frmMain
                 sDataL = sTitle + "[" + iLoc_WorkLen.ToString + "][" + sSndRcv + "]"
             Else
                 sOutChr = DoRetChrFromHex(sSndRcv)
-                iLenChr = CInt(sOutChr.Length)
+                iLenChr = sOutChr.Length
                 sDataL = sTitle + "[" + iLenChr.ToString + "][" + sOutChr + "]"
             End If
 
@@ -781,15 +779,11 @@ Public Class frmMain
 
     '============================================================
     Public Sub DoDispClient_SndData(ByVal sSndRcv As String)
-        Dim sTitle As String
-        sTitle = "SND"
-        Call DoDispClient_SndRcvData(sTitle, sSndRcv)
+        Call DoDispClient_SndRcvData("SND", sSndRcv)
     End Sub
     '============================================================
     Public Sub DoDispClient_RcvData(ByVal sSndRcv As String)
-        Dim sTitle As String
-        sTitle = "RCV"
-        Call DoDispClient_SndRcvData(sTitle, sSndRcv)
+        Call DoDispClient_SndRcvData("RCV", sSndRcv)
     End Sub
     '============================================================
     Public Sub DoDispClient_SndRcvData(ByVal sTitle As String, ByVal sSndRcv As String)
@@ -806,7 +800,7 @@ Public Class frmMain
                 sDataL = sTitle + "[" + iLoc_WorkLen.ToString + "][" + sSndRcv + "]"
             Else
                 sOutChr = DoRetChrFromHex(sSndRcv)
-                iLenChr = CInt(sOutChr.Length)
+                iLenChr = sOutChr.Length
                 sDataL = sTitle + "[" + iLenChr.ToString + "][" + sOutChr + "]"
             End If
 
