@@ -173,7 +173,6 @@ Public Class frmMain
     End Sub
 
     Private Sub btnSend_Click(sender As Object, e As EventArgs) Handles btnSend.Click
-        Dim iRet As Integer
         Dim sDataA As String
         Dim iPortNo As Integer
 
@@ -182,7 +181,7 @@ Public Class frmMain
         sDataA = txtMessage.Text
 
         If G_TCP_UDP = 0 Then   'is TCP
-            iRet = DoSendTCP1_Bin(sDataA)
+            DoSendTCP1_Bin(sDataA)
         Else
             iPortNo = Val(txtPortNo.Text.Trim)
             KSPUDP_Send_BINHEX(sDataA, txtRemoteHost.Text, iPortNo)
@@ -538,11 +537,10 @@ Public Class frmMain
 
     '============================================================
     Private Sub DoTCPClient_DataReceive()
-        Dim iSize As Integer, sDataR As String, sBufR As String = ""
+        Dim iSize As Integer, sDataR As String
 
         If Loc_TCPClientOpenFlag = 0 Then Exit Sub
 
-        sBufR = Nothing
         Try
             Do
                 If Loc_objNetStream.DataAvailable Then
@@ -559,9 +557,6 @@ Public Class frmMain
                     ' ReadTimeout defaults to Infinite (-1), so this exits as soon as no data is
                     ' waiting.
                     If Loc_objNetStream.ReadTimeout <> 0 Then
-                        Exit Sub
-                    End If
-                    If sBufR Is Nothing = False Then
                         Exit Sub
                     End If
                 End If
@@ -591,7 +586,7 @@ Public Class frmMain
         Return iRet
     End Function
     Private Function DoSendTCPClient_Bin_Sub(ByVal buff As String) As Integer
-        Dim sendbtData() As Byte, intPolCnt As Integer
+        Dim intPolCnt As Integer
 
         DoSendTCPClient_Bin_Sub = 0
 
@@ -620,8 +615,6 @@ Public Class frmMain
                 Loc_objNetStream = Loc_objTcpClient.GetStream()
             End If
 
-            sendbtData = System.Text.Encoding.Default.GetBytes(buff)
-
             If optDspHex.Checked Then
                 DoDispClient_SndData(buff)
             Else
@@ -637,11 +630,11 @@ Public Class frmMain
             iLen = buff.Length \ 2
 
             ' The array has iLen + 1 elements, but only the first iLen are filled and written.
-            Dim sendbtData2(iLen) As Byte
+            Dim sendbtData(iLen) As Byte
             For iLoc_a = 1 To iLen
-                sendbtData2(iLoc_a - 1) = DoRetValHex(buff.Substring((iLoc_a - 1) * 2, 2))
+                sendbtData(iLoc_a - 1) = DoRetValHex(buff.Substring((iLoc_a - 1) * 2, 2))
             Next iLoc_a
-            Loc_objNetStream.Write(sendbtData2, 0, iLen)
+            Loc_objNetStream.Write(sendbtData, 0, iLen)
             Loc_objNetStream.Flush()
 
         Catch ex As Exception
