@@ -5,7 +5,7 @@
 Public Class JobTests
 
     <Fact>
-    Public Sub J1_OpensInTcpModeWithSavedSettings()
+    Public Sub OpensInTcpModeWithSavedSettings()
         SaveSetting("UDPTOOL", "UDPNET", "Port", "50123")
         SaveSetting("UDPTOOL", "UDPNET", "RemoteHost", "host-j1")
         Using frm As frmMain = DoShowMainForm()
@@ -17,7 +17,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J2_J8_UdpModeSendsOneDatagram()
+    Public Sub UdpModeSendsOneDatagram()
         Using objPeer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0)), frm As frmMain = DoShowMainForm()
             G_TCP_UDP = 1
             frm.txtRemoteHost.Text = "127.0.0.1"
@@ -30,7 +30,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_J4_TcpClientSendsOnOneConnectionAndShowsReply()
+    Public Sub TcpClientSendsOnOneConnectionAndShowsReply()
         Using frm As frmMain = DoShowMainForm()
             Dim objListener As TcpListener = DoStartPeer(frm)
             frm.txtMessage.Text = "414243"
@@ -49,7 +49,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_NoServerShowsErrorsWithoutCrash()
+    Public Sub NoServerShowsErrorsWithoutCrash()
         Using frm As frmMain = DoShowMainForm()
             frm.txtRemoteHost.Text = "127.0.0.1"
             frm.txtPortNo.Text = DoFreePort().ToString
@@ -60,7 +60,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_DisconnectThenNextSendConnectsAnew()
+    Public Sub DisconnectThenNextSendConnectsAnew()
         Using frm As frmMain = DoShowMainForm()
             Dim objListener As TcpListener = DoStartPeer(frm)
             frm.txtMessage.Text = "41"
@@ -80,7 +80,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_EnterSendsTextAsUtf8AndCloses()
+    Public Sub EnterSendsTextAsUtf8AndCloses()
         Using frm As frmMain = DoShowMainForm()
             Dim objListener As TcpListener = DoStartPeer(frm)
             Dim bytWant() As Byte = System.Text.Encoding.UTF8.GetBytes("hello 送信")
@@ -118,7 +118,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J7_TcpListenShowsBytesAndNewClientReplacesOld()
+    Public Sub TcpListenShowsBytesAndNewClientReplacesOld()
         Using frm As frmMain = DoShowMainForm()
             Dim iPort As Integer = DoFreePort()
             frm.txtPortNo2.Text = iPort.ToString
@@ -136,7 +136,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J7_NonNumericListenPortShowsErrorAndOpensNothing()
+    Public Sub NonNumericListenPortShowsErrorAndOpensNothing()
         Dim sDialog As String = Nothing
         Using frm As frmMain = DoShowMainForm(), tmrClose As New System.Windows.Forms.Timer
             ' The message box is modal: this timer ticks inside it, notes its caption and closes it.
@@ -156,7 +156,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J9_UdpReceiveShowsDatagramsInArrivalOrder()
+    Public Sub UdpReceiveShowsDatagramsInArrivalOrder()
         Using frm As frmMain = DoShowMainForm(), objPeer As New UdpClient()
             Dim iPort As Integer = DoFreePort()
             G_TCP_UDP = 1
@@ -173,7 +173,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J10_AsciiAndHexDisplay()
+    Public Sub AsciiAndHexDisplay()
         Using frm As frmMain = DoShowMainForm()
             Dim objListener As TcpListener = DoStartPeer(frm)
             frm.txtMessage.Text = "414243"
@@ -188,7 +188,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J11_AutoSendsAtOnceThenEveryIntervalAndStops()
+    Public Sub AutoSendsAtOnceThenEveryIntervalAndStops()
         Using frm As frmMain = DoShowMainForm()
             Dim objListener As TcpListener = DoStartPeer(frm)
             frm.txtMessage.Text = "41"
@@ -211,7 +211,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J12_ClosingSavesPortAndHostForNextStart()
+    Public Sub ClosingSavesPortAndHostForNextStart()
         Using frm As frmMain = DoShowMainForm()
             frm.txtPortNo.Text = "50999"
             frm.txtRemoteHost.Text = "host-j12"
@@ -224,7 +224,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J13_ListLinesAndCaughtErrorsGoToLogs()
+    Public Sub ListLinesAndCaughtErrorsGoToLogs()
         Dim sLogDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
         Dim objBusy As New TcpListener(IPAddress.Any, 0)
         objBusy.Start()
