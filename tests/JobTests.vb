@@ -1,5 +1,5 @@
 '====================================================================
-' ../shared/JOBS.md の各ジョブを frmMain から通す
+' 利用者の各操作を frmMain から通す
 '====================================================================
 <Collection("Forms")>
 Public Class JobTests
@@ -7,12 +7,12 @@ Public Class JobTests
     <Fact>
     Public Sub OpensInTcpModeWithSavedSettings()
         SaveSetting("UDPTOOL", "UDPNET", "Port", "50123")
-        SaveSetting("UDPTOOL", "UDPNET", "RemoteHost", "host-j1")
+        SaveSetting("UDPTOOL", "UDPNET", "RemoteHost", "host-saved")
         Using frm As frmMain = DoShowMainForm()
             Assert.Equal("TCP/IP Client/Server", frm.Text)
             Assert.True(frm.optDspHex.Checked)
             Assert.Equal("50123", frm.txtPortNo.Text)
-            Assert.Equal("host-j1", frm.txtRemoteHost.Text)
+            Assert.Equal("host-saved", frm.txtRemoteHost.Text)
         End Using
     End Sub
 
@@ -214,12 +214,12 @@ Public Class JobTests
     Public Sub ClosingSavesPortAndHostForNextStart()
         Using frm As frmMain = DoShowMainForm()
             frm.txtPortNo.Text = "50999"
-            frm.txtRemoteHost.Text = "host-j12"
+            frm.txtRemoteHost.Text = "host-closed"
             frm.Close()
         End Using
         Using frm As frmMain = DoShowMainForm()
             Assert.Equal("50999", frm.txtPortNo.Text)
-            Assert.Equal("host-j12", frm.txtRemoteHost.Text)
+            Assert.Equal("host-closed", frm.txtRemoteHost.Text)
         End Using
     End Sub
 
