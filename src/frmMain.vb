@@ -11,7 +11,7 @@ Public Class frmMain
     Private Const C_AUTO_TICKS_PER_SEC As Integer = 10 'tmrAuto(100ms)の1秒あたりのTick数
 
     Dim Loc_ListenPortNo1 As Integer         '指定ポート
-    Dim Loc_SystemCount As Integer           '0から+1しています
+    Dim Loc_AutoTickCount As Integer         '0から+1しています
     Dim Loc_ClientInterval As Integer
 
     Const C_ME As String = "TCPUDPNET"
@@ -351,10 +351,10 @@ Public Class frmMain
 
     Private Sub tmrAuto_Tick(sender As Object, e As EventArgs) Handles tmrAuto.Tick
 
-        Loc_SystemCount += 1
-        If Loc_SystemCount < Loc_ClientInterval Then Exit Sub
+        Loc_AutoTickCount += 1
+        If Loc_AutoTickCount < Loc_ClientInterval Then Exit Sub
 
-        Loc_SystemCount = 0
+        Loc_AutoTickCount = 0
         ' The timer ticks every 100 ms, so seconds are multiplied by 10 to get a tick count. For
         ' example "3" gives 30 ticks, which is 3 s. The value is read when a send fires and
         ' applies to the next wait. Auto sets Loc_ClientInterval to 0, so the first tick after Auto
